@@ -1,7 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports Amazon
-Imports Amazon.S3
 Imports System.IO
 Imports TELVINO.ARMupdtInst.modACIT
 
@@ -971,7 +969,7 @@ ProcError:
         sPW = "<NET_LICENSE_FILE_PASSWORD>"
       End If
 
-      FE.Initialize(sPW)
+      FE.SetKey(sPW)
       sInput = FE.Decrypt(sFileName)
       sSetupFiles = sInput.Split(ControlChars.Cr)
       For iID = 0 To sSetupFiles.GetUpperBound(0)

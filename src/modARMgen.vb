@@ -21,9 +21,9 @@ Module modARMgen
         Dim StartTime As Single
         Dim EndTime As Single
 On Error GoTo E0
-        StartTime = Timer
+        StartTime = DateAndTime.Timer
         EndTime = StartTime + Ticks * 0.055
-        Do Until Timer > EndTime Or Timer < StartTime
+        Do Until DateAndTime.Timer > EndTime Or DateAndTime.Timer < StartTime
         Loop
 ErrReturn:
         Exit Sub

@@ -31,6 +31,7 @@ Module modMain
 
     Private Const MAX_PATH As Short = 260
     Public Const CSIDL_APPDATA = &H1A   ' \Application Data
+    Public Const CSIDL_COMMON_APPDATA = &H23   ' \All Users\Application Data
     Public Const CSIDL_FLAG_CREATE = &H8000     ' force folder creation in SHGetFolderPath()
     Public Const SHGFP_TYPE_CURRENT As Short = &H0
     Public Const S_OK As Short = &H0
@@ -100,10 +101,6 @@ Module modMain
         Upgraded = 4
         Expired = 5
     End Enum
-
-    Private Declare Function SHGetFolderPath Lib "shfolder" _
-   Alias "SHGetFolderPathA" (ByVal hwndOwner As Integer, ByVal nFolder As Integer, _
-   ByVal hToken As Integer, ByVal dwFlags As Integer, ByVal pszPath As String) As Integer
 
     Public Sub RunUpdater()
         Dim bProceed As Boolean

@@ -1,15 +1,14 @@
 Module modProcesses
 
-	Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
 
-	Private Structure PROCESS_INFORMATION
+	Friend Structure PROCESS_INFORMATION
 		Public hProcess As Integer
 		Public hThread As Integer
 		Public dwProcessID As Integer
 		Public dwThreadID As Integer
 	End Structure
 
-	Private Structure STARTUPINFO
+	Friend Structure STARTUPINFO
 		Public cb As Integer
 		Public lpReserved As String
 		Public lpDesktop As String
@@ -30,13 +29,6 @@ Module modProcesses
 		Public hStdError As Integer
 	End Structure
 
-	Private Declare Function CreateProcessA Lib "kernel32" (ByVal lpApplicationName As Integer, ByVal lpCommandLine As String, ByVal lpProcessAttributes As Integer, ByVal lpThreadAttributes As Integer, ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As Integer, ByVal lpCurrentDirectory As Integer, ByRef lpStartupInfo As STARTUPINFO, ByRef lpProcessInformation As PROCESS_INFORMATION) As Integer
-	Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
-	Private Declare Function GetExitCodeProcess Lib "kernel32" (ByVal hProcess As Integer, ByRef lpExitCode As Integer) As Integer
-	Private Declare Function GetSystemMetrics Lib "user32" (ByVal nIndex As Integer) As Integer
-	Private Declare Function GetCurrentProcessId Lib "kernel32" () As Integer
-	Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
-	Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
 	Private Const Normal_Priority_Class As Integer = &H20
 	''' <summary>
