@@ -58,7 +58,7 @@ Partial Class SelectUpdatesForm
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
-        Me.TableLayoutPanel1.Controls.Add(Me.lblhdgMaintEnd, 0, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.lblhdgMaintEnd, 1, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.lblHdgDescription, 5, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.lblHdgSelected, 0, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.lblHdgStatus, 2, 0)

@@ -273,7 +273,7 @@ Module modACIT
           ComponentInfo(NumKeys).INI_URL = sINI_URL & "/coop_updt/basfupdt.txt"
           ComponentInfo(NumKeys).Updt_Path = sINI_URL & "/coop_updt"
           ComponentInfo(NumKeys).Updt_Exe = "BASFcoop.exe"
-          ComponentInfo(NumKeys).MaintEndDate = CalcCustExpirationDate(8, ThisClient.CustHasMaintEnd, ThisClient.CustExpiring, ThisClient.CustExpired)
+          ComponentInfo(NumKeys).MaintEndDate = CalcCustExpirationDate(16, ThisClient.CustHasMaintEnd, ThisClient.CustExpiring, ThisClient.CustExpired)
 
           NumKeys = NumKeys + 1
           ComponentInfo(NumKeys).Key = "BASFcoopDict"

@@ -943,7 +943,7 @@ Module modMain
             LastItem = NumProgramKeys + NumKeys - 1
         End If
         Dim NeedsUpdate As String
-        For i = 0 To NumProgramKeys + NumKeys - 1
+        For i = FirstItem To LastItem
             If i < 3 Then
                 If SQLiteMode = 1 Then
                     ComponentInfo(i).CurrentStatus = eStatusType.UpdateCannotBeAccessed
