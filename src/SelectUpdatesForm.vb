@@ -550,6 +550,7 @@ Public Class SelectUpdatesForm
                         If (InstallKey < ((NumProgramKeys + NumKeys) - 1)) Then
                             If (String.Compare(ComponentInfo(InstallKey).Key & "Dict", ComponentInfo(InstallKey + 1).Key, True) = 0) Then
                                 InstallKey = InstallKey + 1
+                                TableRow = TableRow + 1
                             End If
                         End If
                     End If

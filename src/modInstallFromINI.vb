@@ -251,7 +251,8 @@ Module modInstallFromINI
         iDeleteFile(FromPath)
 
 
-        ExecuteProcess(ProcessWindowStyle.Normal, sProgDirs(DirID.TalnovioDataMgt) & "\ARM_Install\Azure\ARMazure.exe", SourceDir & "|" & CabName & "|" & FromPath, -1, False)
+        ' Quoted as one argument, so that the backslashes of the destination reach the tool as they are.
+        ExecuteProcess(ProcessWindowStyle.Normal, sProgDirs(DirID.TalnovioDataMgt) & "\ARM_Install\Azure\ARMazure.exe", Chr(34) & SourceDir & "|" & CabName & "|" & FromPath & Chr(34), -1, False)
 
         Dim AzureDownloaded As Boolean = My.Computer.FileSystem.FileExists(FromPath)
 

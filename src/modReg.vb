@@ -58,7 +58,11 @@ Module modReg
             ElseIf lMasterKey = HKEY_CURRENT_USER Then
                 Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\" & sKeyLocation, sKey, sValue, Microsoft.Win32.RegistryValueKind.String)
             ElseIf lMasterKey = HKEY_LOCAL_MACHINE Then
-                Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\" & sKeyLocation, sKey, sValue, Microsoft.Win32.RegistryValueKind.String)
+                ' The key is written through and closed at once, so an installer started next reads and writes the same values.
+                oRegKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(sKeyLocation)
+                oRegKey.SetValue(sKey, sValue, Microsoft.Win32.RegistryValueKind.String)
+                oRegKey.Flush()
+                oRegKey.Close()
             End If
 
             lRC = 0

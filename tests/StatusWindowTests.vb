@@ -5,10 +5,15 @@ Imports System.IO
 
 <Collection("ARM")>
 Public Class StatusWindowTests
-    Private Const WebUpdt As String = "Software\Garredex Data Management\ARM\WebUpdt"
-    Private Const ArmWebUpdt As String = "Software\Garredex Data Management\ARM\A\WebUpdt"
+    Friend Const WebUpdt As String = "Software\Garredex Data Management\ARM\WebUpdt"
+    Friend Const ArmWebUpdt As String = "Software\Garredex Data Management\ARM\A\WebUpdt"
 
     Public Sub New()
+        Reset()
+    End Sub
+
+    ''' <summary>A fresh installation and licence database, and the run type a plain start gives.</summary>
+    Friend Shared Sub Reset()
         ArmEnvironment.SeedInstalledArm()
         For Each sKey As String In {WebUpdt, ArmWebUpdt, "Software\Garredex Data Management\ARM\9\WebUpdt"}
             DeleteHKLMRegistryKey(sKey)
@@ -64,7 +69,7 @@ Public Class StatusWindowTests
     Friend Shared Sub ServeArmIni(ByVal sArmVersion As String, ByVal sDefVersion As String)
         ArmEnvironment.Serve("files.gdmdata.example/apatchA/armupdt.txt",
             "[armupdtA]" & vbCrLf & "Component=ARM" & vbCrLf & "Version=" & sArmVersion & vbCrLf & "VersionDescription=2026.1" & vbCrLf &
-            "Exe=Update.exe" & vbCrLf & "CommandLine=/COMPANYID=:#CompanyID" & vbCrLf &
+            "Exe=Update.exe" & vbCrLf & "CommandLine=/COMPANYID=:#CompanyID" & vbCrLf & "BackupFile=A7.ARMupdtInst.ini" & vbCrLf &
             "[GDMdef]" & vbCrLf & "Component=ARM Definitions" & vbCrLf & "Version=" & sDefVersion & vbCrLf & "VersionDescription=Defs " & sDefVersion & vbCrLf)
     End Sub
 
@@ -87,7 +92,7 @@ Public Class StatusWindowTests
         Assert.Equal("GDMdict", Cell(f, kSelectedCol, 3).Text)
         Assert.Equal("Update is unavailable", Cell(f, kStatusCol, 3).Text)
         Assert.False(Cell(f, kSelectedCol, 3).Enabled)
-        Assert.Equal("1", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & ArmWebUpdt & "\armupdtA", "NeedsUpdate", ""))
+        Assert.Equal("1", ArmEnvironment.RegValue(ArmWebUpdt & "\armupdtA", "NeedsUpdate"))
         Assert.True(f.cmdOK.Enabled)
         Assert.Equal("Updates are available. Select 'Install Updates' to run available updates.", f.lblMessage.Text)
         Assert.False(f.cmdRenew.Visible)
@@ -201,9 +206,9 @@ Public Class StatusWindowTests
 
         Assert.Equal({"armupdtA", "GDMdef", "GDMdict", "BaseC4coop", "DictC4", "MyAddOn"},
                      ComponentInfo.Select(Function(ci) ci.Key).ToArray())
-        Assert.Equal("TRUE", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & ArmEnvironment.ArmKey, "UseMDB", ""))
-        Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(WebUpdt & "\BCScoop"))
-        Assert.Null(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & WebUpdt, "Update3", Nothing))
+        Assert.Equal("TRUE", ArmEnvironment.RegValue(ArmEnvironment.ArmKey, "UseMDB"))
+        Assert.Null(ArmEnvironment.RegValue(WebUpdt & "\BCScoop", "Version"))
+        Assert.Null(ArmEnvironment.RegValue(WebUpdt, "Update3"))
         ReadUpdateInfoFromRegistry()
         Assert.Equal("https://files.vendor.example/addon/addon.txt", ComponentInfo(5).INI_URL)
         DeleteHKLMRegistryString(ArmEnvironment.ArmKey, "UseMDB")

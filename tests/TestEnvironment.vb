@@ -147,19 +147,31 @@ Public Class ArmEnvironment
         File.WriteAllText(sFile, sContent)
     End Sub
 
-    ''' <summary>Answers the first window of type T that opens, from inside its modal loop.</summary>
-    Public Shared Sub WhenShown(Of T As Form)(ByVal answer As Action(Of T))
+    ''' <summary>Answers each window of type T (and title, when given) that opens, from inside its modal loop, until the timer is stopped.</summary>
+    Public Shared Function WhenShown(Of T As Form)(ByVal answer As Action(Of T), Optional ByVal sTitle As String = Nothing) As Timer
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
                                  For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible Then
-                                         tmr.Stop()
+                                     If TypeOf f Is T AndAlso f.Visible AndAlso f.Modal AndAlso (sTitle Is Nothing OrElse f.Text = sTitle) Then
                                          answer(CType(f, T))
                                          Exit For
                                      End If
                                  Next
                              End Sub
         tmr.Start()
+        Return tmr
+    End Function
+
+    ''' <summary>A registry value under HKLM, or Nothing; the key is closed again so that Mono reads it afresh next time.</summary>
+    Public Shared Function RegValue(ByVal sKey As String, ByVal sName As String) As String
+        Using k As RegistryKey = Registry.LocalMachine.OpenSubKey(sKey)
+            If k Is Nothing Then Return Nothing
+            Return CStr(k.GetValue(sName))
+        End Using
+    End Function
+
+    Public Shared Sub Catalogue(ByVal sLine As String)
+        File.AppendAllText(Path.Combine(Data, "catalogue.ini"), sLine & vbLf)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
