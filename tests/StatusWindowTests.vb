@@ -23,6 +23,7 @@ Public Class StatusWindowTests
         Next
         ConnectToDatabaseViaADO("data source=" & ArmEnvironment.DbFile)
         ForceDefUpdate = 0
+        SQLiteMode = 0
         RunType = eRunType.CheckForUpdate
     End Sub
 

@@ -31,9 +31,11 @@ Public Class ArmEnvironment
         Data = Path.Combine(Root, "data")
         InstallDir = Path.Combine(Root, "ARM")
         DefRoot = Path.Combine(Root, "ARMdef")
-        For Each sDir As String In {Data, InstallDir, DefRoot}
+        For Each sDir As String In {Data, InstallDir, DefRoot, Path.Combine(Root, "tmp")}
             Directory.CreateDirectory(sDir)
         Next
+        ' What the program downloads to the temp folder is removed with the rest.
+        Environment.SetEnvironmentVariable("TMPDIR", Path.Combine(Root, "tmp"))
         Dim sBin As String = AppDomain.CurrentDomain.BaseDirectory
         Run("chmod", "+x """ & Path.Combine(sBin, "expand.exe") & """")
         Environment.SetEnvironmentVariable("PATH", sBin & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
@@ -126,6 +128,7 @@ Public Class ArmEnvironment
 
     Public Shared Sub SeedInstalledArm()
         lSetRegistryString(HKEY_LOCAL_MACHINE, ArmKey, "ARMversion", "A")
+        lSetRegistryString(HKEY_LOCAL_MACHINE, ArmKey, "ARMVersion", "A") ' the permission check's spelling
         lSetRegistryString(HKEY_LOCAL_MACHINE, ArmKey & "\A", "Install Path", InstallDir)
         lSetRegistryString(HKEY_LOCAL_MACHINE, ArmKey, "Definition Root Path", DefRoot)
         lSetRegistryString(HKEY_LOCAL_MACHINE, ArmKey, "UseSQLite", "True")

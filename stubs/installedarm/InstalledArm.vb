@@ -18,6 +18,8 @@ Module InstalledArm
             Directory.CreateDirectory(sFolder)
         Next
         Registry.SetValue(sARM, "ARMversion", "A")
+        ' Mono's registry tells value names apart by case, and the permission check reads this spelling.
+        Registry.SetValue(sARM, "ARMVersion", "A")
         Registry.SetValue(sARM & "\A", "Install Path", sInstall)
         Registry.SetValue(sARM, "Definition Root Path", sDefRoot)
         Registry.SetValue(sARM, "UseSQLite", "True")
