@@ -27,6 +27,7 @@ Public Class ArmEnvironment
     Public Shared DbFile As String
 
     Public Sub New()
+        frmMsg = New MsgForm ' the first window, before any environment variable is changed
         Root = Path.Combine(Path.GetTempPath(), "armtests-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Data = Path.Combine(Root, "data")
         InstallDir = Path.Combine(Root, "ARM")
@@ -48,7 +49,6 @@ Public Class ArmEnvironment
         WebServerStub.WebServer.Start(Data, Port)
         BuildLicenceDatabase()
         SeedInstalledArm()
-        frmMsg = New MsgForm
     End Sub
 
     Public Shared Function RepoFile(ByVal sRel As String) As String
