@@ -98,6 +98,30 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub DetectAndRepairReinstallsArmWithoutTheRightsDialog()
+        StatusWindowTests.ServeArmIni("1320260101", "20261201")
+        lSetRegistryString(HKEY_LOCAL_MACHINE, ArmWebUpdt & "\armupdtA", "Version", "1320260101")
+        lSetRegistryString(HKEY_LOCAL_MACHINE, WebUpdt & "\GDMdef", "Version", "20261201")
+        ArmEnvironment.Catalogue("Update.exe=" & ArmWebUpdt & "\armupdtA|1320260101")
+        RunType = eRunType.DetectAndRepair
+        Dim sSeen As New List(Of String)
+        Dim tmr As Timer = ArmEnvironment.WhenShown(Of frmNeedRights)(Sub(d)
+                                                                           sSeen.Add(d.Label3.Text)
+                                                                           d.cmdOK.PerformClick()
+                                                                       End Sub)
+        Dim f As SelectUpdatesForm = StatusWindowTests.ShowStatusWindow(StatusWindowTests.SignIn(StatusWindowTests.Client()))
+        ' RunUpdater runs a Detect and Repair without asking, and the up-to-date ARM is installed again.
+        f.RunSelectedUpdates(0)
+        tmr.Stop()
+
+        Assert.Empty(sSeen)
+        Assert.Equal("Update Initiated", Cell(f, kStatusCol, 1).Text)
+        Assert.Equal("/NO_PROMPT /COMPANYID=20", RegVersion(ArmWebUpdt & "\armupdtA", "Arguments"))
+        Assert.Equal("1320260101", RegVersion(ArmWebUpdt & "\armupdtA"))
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub InstallFromIniCarriesOutEachAction()
         Dim sT As String = ArmEnvironment.DefRoot & "/T"
         Dim sSrc As String = Path.Combine(ArmEnvironment.Root, "src")

@@ -14,7 +14,7 @@ Public Class OtherJobsTests
     Public Sub New()
         StatusWindowTests.Reset()
         File.WriteAllText(Path.Combine(ArmEnvironment.Data, "catalogue.ini"), "")
-        For Each sName As String In {"ARMperm", "ARMrenewUpd", "SQLite3ODBC", "sqliteodbc_full", "dotNetFx45", "R-win", "ARMupdtPre"}
+        For Each sName As String In {"ARMperm", "ARMrenewUpd", "sqliteodbc_full", "ARMupdtPre"}
             ArmEnvironment.Catalogue(sName & ".exe=" & Ran & sName & "|1")
         Next
         m_BoxAnswer = ArmEnvironment.WhenShown(Of Form)(Sub(d)
@@ -27,8 +27,22 @@ Public Class OtherJobsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_BoxAnswer.Stop()
-        DeleteHKLMRegistryKey("Software\Garredex Data Management\ARM\Ran")
+        For Each sKey As String In {"Software\Garredex Data Management\ARM\Ran", "SOFTWARE\Microsoft\NET Framework Setup", "SOFTWARE\Microsoft\DevDiv", "Software\R-core"}
+            DeleteHKLMRegistryKey(sKey)
+        Next
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKey("SOFTWARE\Microsoft", False)
+        If File.Exists(SQLiteDriver) Then
+            File.Delete(SQLiteDriver)
+            Directory.Delete(Path.GetDirectoryName(SQLiteDriver))
+        End If
     End Sub
+
+    ''' <summary>The ODBC driver file the program looks for, where Mono resolves it.</summary>
+    Private Shared ReadOnly Property SQLiteDriver As String
+        Get
+            Return Path.GetFullPath((Environment.SystemDirectory & "\..\SysWow64\sqlite3odbc.dll").Replace("\", "/"))
+        End Get
+    End Property
 
     Private Shared Function HasRun(ByVal sName As String) As Boolean
         Return ArmEnvironment.RegValue(Ran & sName, "Version") = "1"
@@ -172,21 +186,25 @@ Public Class OtherJobsTests
 
     <Fact>
     Public Sub PrerequisitesAreDownloadedAndRun()
-        ' SQLite: without "UseSQLite" the prerequisite installer is fetched and run; the driver is still missing.
+        ' SQLite: without "UseSQLite" the driver's and the VC runtime's installers are fetched and run.
+        ArmEnvironment.Catalogue("SQLite3ODBC.exe=" & Ran & "SQLite3ODBC|1|Version|" & SQLiteDriver)
+        ArmEnvironment.Catalogue("vcredist_2012(4)_x86.exe=SOFTWARE\Microsoft\DevDiv\vc\Servicing\11.0\RuntimeMinimum|1|Install")
         DeleteHKLMRegistryString(ArmEnvironment.ArmKey, "UseSQLite")
         Dim ThisClient As New ClientInfoType With {.Company = "Acme"}
         CheckSqlite(ThisClient)
         Assert.True(HasRun("SQLite3ODBC"))
-        Assert.Equal(1, SQLiteMode)
-        Assert.Equal("FALSE", ArmEnvironment.RegValue(ArmEnvironment.ArmKey, "UseSQLite"))
+        Assert.Equal(0, SQLiteMode)
+        Assert.Equal("True", ArmEnvironment.RegValue(ArmEnvironment.ArmKey, "UseSQLite"))
 
         ' ARM before 10: .NET and R installers, and ARMupdtPre.
         ARMversion = 9
+        ArmEnvironment.Catalogue("dotNetFx45.exe=SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full|528040|Release")
+        ArmEnvironment.Catalogue("R-win.exe=Software\R-core\R|/opt/R|InstallPath")
         ArmEnvironment.Serve("files.vendor-site.example/R/Rexe.txt", "[Setup]")
         Dim f As New SelectUpdatesForm
-        Assert.False(f.CheckPrerequisites())
-        Assert.True(HasRun("dotNetFx45"))
-        Assert.True(HasRun("R-win"))
+        Assert.True(f.CheckPrerequisites())
+        Assert.Equal("528040", ArmEnvironment.RegValue("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release"))
+        Assert.Equal("/opt/R", ArmEnvironment.RegValue("Software\R-core\R", "InstallPath"))
         ARMupdtPre()
         Assert.True(HasRun("ARMupdtPre"))
         Assert.Contains("Security Confirmation", m_Boxes)
