@@ -1,6 +1,7 @@
 ' The status window's other buttons, the run modes, the check-for-updates date, the single
 ' instance listener, the prerequisites and the debug log. Every program the vendor's server
-' hands out here is the stand-in installer, which records under Ran\<name> that it ran.
+' hands out here is the stand-in installer, which records under Ran\<name> that it ran (the
+' prerequisite installers: where the real ones leave their values).
 Imports System.IO
 
 <Collection("ARM")>
@@ -186,11 +187,16 @@ Public Class OtherJobsTests
 
     <Fact>
     Public Sub PrerequisitesAreDownloadedAndRun()
-        ' SQLite: without "UseSQLite" the driver's and the VC runtime's installers are fetched and run.
-        ArmEnvironment.Catalogue("SQLite3ODBC.exe=" & Ran & "SQLite3ODBC|1|Version|" & SQLiteDriver)
-        ArmEnvironment.Catalogue("vcredist_2012(4)_x86.exe=SOFTWARE\Microsoft\DevDiv\vc\Servicing\11.0\RuntimeMinimum|1|Install")
+        ' SQLite: without "UseSQLite" the driver's installer is fetched; when the server has none, the driver is missing.
         DeleteHKLMRegistryString(ArmEnvironment.ArmKey, "UseSQLite")
         Dim ThisClient As New ClientInfoType With {.Company = "Acme"}
+        CheckSqlite(ThisClient)
+        Assert.Equal(1, SQLiteMode)
+        Assert.Equal("FALSE", ArmEnvironment.RegValue(ArmEnvironment.ArmKey, "UseSQLite"))
+
+        ' The next run tries again: the driver's and the VC runtime's installers are run.
+        ArmEnvironment.Catalogue("SQLite3ODBC.exe=" & Ran & "SQLite3ODBC|1|Version|" & SQLiteDriver)
+        ArmEnvironment.Catalogue("vcredist_2012(4)_x86.exe=SOFTWARE\Microsoft\DevDiv\vc\Servicing\11.0\RuntimeMinimum|1|Install")
         CheckSqlite(ThisClient)
         Assert.True(HasRun("SQLite3ODBC"))
         Assert.Equal(0, SQLiteMode)
