@@ -302,6 +302,11 @@ Public Class SelectUpdatesForm
 
     End Sub
 
+    ' Mono's ShowDialog disables a form that was shown before (Detect and Repair shows this one twice): turn it back on.
+    Private Sub SelectUpdatesForm_VisibleChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        If Me.Visible Then Me.Enabled = True
+    End Sub
+
     Sub EnableOkButton()
 
         Dim key As Int32

@@ -118,6 +118,17 @@ Public Class InstallTests
         Assert.Equal("Update Initiated", Cell(f, kStatusCol, 1).Text)
         Assert.Equal("/NO_PROMPT /COMPANYID=20", RegVersion(ArmWebUpdt & "\armupdtA", "Arguments"))
         Assert.Equal("1320260101", RegVersion(ArmWebUpdt & "\armupdtA"))
+        ' RunUpdater then shows the same window with ShowDialog; its Close must work (the timer hides it in any case).
+        Dim bEnabled As Boolean
+        tmr = ArmEnvironment.WhenShown(Of SelectUpdatesForm)(Sub(d)
+                                                                 bEnabled = d.Enabled
+                                                                 d.cmdCancel.PerformClick()
+                                                                 d.Hide()
+                                                             End Sub)
+        f.ShowDialog()
+        tmr.Stop()
+        Assert.True(bEnabled)
+        Assert.Equal("X", f.cmdCancel.Tag)
         f.Close()
     End Sub
 
