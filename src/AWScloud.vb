@@ -40,8 +40,9 @@ Public Class AWScloud
                 .Key = sFileName
             End With
             ' Process response.
-            Dim response As GetObjectResponse = m_AWSclient.GetObject(request)
-            response.WriteResponseStreamToFile(sDestFile)
+            Using response As GetObjectResponse = m_AWSclient.GetObject(request)
+                response.WriteResponseStreamToFile(sDestFile)
+            End Using
             Application.DoEvents()
             Cursor.Current = Cursors.WaitCursor
             Return True

@@ -123,6 +123,7 @@ Public Class SelectUpdatesForm
                 Dim f As New TELVINO.ARMupdtInst.frmEULA
                 Dim ret As Integer = f.ShowDialog()
                 Ok = (ret = DialogResult.OK)
+                f.Dispose()
             End If
         End If
 
@@ -161,8 +162,9 @@ Public Class SelectUpdatesForm
                                 ReadUpdateInfoFromRegistry(key)
                                 SetStatus(key)
                             Else
-                                DisplayDownloadPath = DisplayPath(UpdtFile)
+                                DisplayDownloadPath = DisplayPath(ComponentInfo(key).Updt_Path)
                                 TempFile = TempPath + ComponentInfo(key).Updt_Exe
+                                sInstallCommand = ""
                                 If Not IsNullString(ComponentInfo(key).Updt_CommandLine) Then
                                     sInstallCommand = ComponentInfo(key).Updt_CommandLine
                                     sInstallCommand = sInstallCommand.Replace(":#CompanyID", UserCompanyID)
@@ -251,6 +253,7 @@ Public Class SelectUpdatesForm
 
                                     frmNeed.lblNeedPerm.Text = sMsg
                                     frmNeed.ShowDialog()
+                                    frmNeed.Dispose()
                                     If key = 0 Then
                                         Exit For
                                     End If
@@ -512,7 +515,7 @@ Public Class SelectUpdatesForm
         Temp = ThisPath
 
         ThisPath = Replace(ThisPath, "\", "/")
-        i = InStr(8, ThisPath, "/", CompareMethod.Text)
+        i = InStr(Math.Max(8, InStr(ThisPath, "://") + 3), ThisPath, "/", CompareMethod.Text)
         If i Then
             Temp = Strings.Left(ThisPath, i - 1)
         End If
@@ -559,6 +562,7 @@ Public Class SelectUpdatesForm
                             End If
                         End If
                     End If
+                    f.Dispose()
                 End If
             End If
         End If

@@ -108,6 +108,7 @@ Module modInstallFromINI
         Try
             My.Computer.FileSystem.CopyDirectory(S, D, String.Compare(OW, "Always", True) = 0)
         Catch ex As Exception
+            Return False
         End Try
 
         Return True
@@ -221,8 +222,9 @@ Module modInstallFromINI
 
         AWScopy = cloud.DownloadFile(Bucket, Zip, ZipFile)
         If AWScopy Then
-            Dim archive As ZipArchive = System.IO.Compression.ZipFile.Open(ZipFile, ZipArchiveMode.Read)
-            archive.GetEntry(File).ExtractToFile(Dest, True)
+            Using archive As ZipArchive = System.IO.Compression.ZipFile.Open(ZipFile, ZipArchiveMode.Read)
+                archive.GetEntry(File).ExtractToFile(Dest, True)
+            End Using
         End If
     End Function
     '******************************************************************************************************

@@ -66,15 +66,18 @@ Module modProcesses
 		' containing spaces must arrive already quoted.
 		Ret = CreateProcessA(0, sExe & " " & sCmdLine, 0, 0, 1, Normal_Priority_Class, 0, 0, start, proc)
 		If Ret = 0 Then
-			' If elevation is needed, the program is started again through the shell with
-			' "runas", and this waits until it exits.
+			' Not started: -1. If elevation is needed, the program is started again through the
+			' shell with "runas", and this waits until it exits; its exit code is not known.
+			Ret = -1
 			If Err.LastDllError = ERROR_ELEVATION_REQUIRED Then
 				ExecuteProcess(ProcessWindowStyle.Normal, sExe, sCmdLine, INFINITE, True)
 			End If
+		Else
+			Ret = WaitForSingleObject(proc.hProcess, INFINITE)
+			Call GetExitCodeProcess(proc.hProcess, Ret)
+			Call CloseHandle(proc.hThread)
+			Call CloseHandle(proc.hProcess)
 		End If
-		Ret = WaitForSingleObject(proc.hProcess, INFINITE)
-		Ret = GetExitCodeProcess(proc.hProcess, Ret)
-		Call CloseHandle(proc.hProcess)
 		ExecCmd = Ret
 	End Function
 
@@ -331,7 +334,7 @@ Module modProcesses
 			StartInfo.Verb = "runas"
 		End If
 		StartInfo.Arguments = sCmdLine
-		StartInfo.WindowStyle = ProcessWindowStyle.Normal
+		StartInfo.WindowStyle = WindowState
 		' The "runas" verb only takes effect through the shell, so this must stay True.
 		StartInfo.UseShellExecute = True
 		'   opens a file -or-

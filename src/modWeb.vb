@@ -29,8 +29,7 @@ Module modWeb
                 ARMValUp.WriteToDebugLog("httpDownload: Downloading " & URI)
 
                 Net.ServicePointManager.Expect100Continue = True
-                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Ssl3 Or Net.SecurityProtocolType.Tls _
-                      Or Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
+                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
 
 
                 Dim request = DirectCast(WebRequest.Create(URI), HttpWebRequest)
@@ -52,7 +51,7 @@ Module modWeb
                     Using bytStream As Stream = response.GetResponseStream
 
                         lsMsg = "Downloading..."
-                        Dim dialogBox As New DownloadForm
+                        Using dialogBox As New DownloadForm
 
                         If Not IsNullString(DialogTitle) Then
                             dialogBox.Text = DialogTitle
@@ -89,7 +88,7 @@ Module modWeb
                                     End If
 
                                     If Not ExpectedSize = 0 Then
-                                        dialogBox.pb.Value = CInt(intTotalSize / 1000)
+                                        dialogBox.pb.Value = Math.Min(CInt(intTotalSize / 1000), ExpectedSize)
                                         intPct = CInt(intTotalSize / 10 / ExpectedSize)
                                         lsMsg = "Downloading... " & Format(intPct, "##") & "%"
                                     Else
@@ -110,6 +109,7 @@ Module modWeb
                             dialogBox.Close()
                             dialogBox.Dispose()
                         End Using
+                        End Using
 
                         bytStream.Close()
 
@@ -119,12 +119,7 @@ Module modWeb
 
             Catch ex As Exception
 
-                If InStr(URI, "https://") Then      'If we were using https, then fall back to http without the 's'
-                    URI = Replace(URI, "https://", "http://")
-                    success = HttpDownload(URI, Username, Password, LocalFile, ExpectedSize)
-                Else
-                    success = False
-                End If
+                success = False
 
                 If Not success = True Then
                     ARMValUp.WriteToDebugLog("httpDownload: Error" & ControlChars.CrLf & URI & ControlChars.CrLf & ex.Message)

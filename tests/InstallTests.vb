@@ -46,11 +46,14 @@ Public Class InstallTests
             "File=codes.txt", "Dest=%DefRoot%\GDMdef\codes.txt"))
         ArmEnvironment.Serve("files.gdmdata.example/pp/C1/gdmcodes/codes.txt", "codes 2026")
         ArmEnvironment.Catalogue("Update.exe=" & ArmWebUpdt & "\armupdtA|1320260101")
+        ' An installer without a command line after ARM's, which has one.
+        ArmEnvironment.Serve("files.gdmdata.example/pp/C3/coop_updt/basfupdt.txt", Ini("[BASFcont]", "Component=Contract", "Version=9"))
+        ArmEnvironment.Catalogue("BASFcont.exe=" & WebUpdt & "\BASFcont|9")
         Directory.CreateDirectory(ArmEnvironment.DefRoot & "/GDMdef")
         Directory.CreateDirectory(ArmEnvironment.InstallDir & "/ARMBackup")
         File.WriteAllText(ArmEnvironment.InstallDir & "/ARMBackup/A7.ARMupdtInst.ini.a7z", "backup")
 
-        Dim f As SelectUpdatesForm = StatusWindowTests.ShowStatusWindow(StatusWindowTests.SignIn(StatusWindowTests.Client()))
+        Dim f As SelectUpdatesForm = StatusWindowTests.ShowStatusWindow(StatusWindowTests.SignIn(StatusWindowTests.Client(AddIns:=8)))
         Assert.True(CType(Cell(f, kSelectedCol, 3), CheckBox).Checked)
         f.cmdOK.PerformClick()
 
@@ -59,6 +62,8 @@ Public Class InstallTests
         Assert.Equal("1320260101", RegVersion(ArmWebUpdt & "\armupdtA"))
         Assert.Equal("/NO_PROMPT /COMPANYID=20", RegVersion(ArmWebUpdt & "\armupdtA", "Arguments"))
         Assert.Equal("20261215", RegVersion(WebUpdt & "\GDMdict"))
+        Assert.Equal("9", RegVersion(WebUpdt & "\BASFcont"))
+        Assert.Equal("/NO_PROMPT", RegVersion(WebUpdt & "\BASFcont", "Arguments"))
         Assert.Equal("codes 2026", File.ReadAllText(ArmEnvironment.DefRoot & "/GDMdef/codes.txt"))
         Assert.Single(Directory.GetFiles(ArmEnvironment.InstallDir & "/Backup", "A7.ARMupdtInst.ini_*.zip"))
 

@@ -33,19 +33,34 @@ Public Class StartTests
         Assert.Equal(New Date(2026, 12, 1), DbDateStamp)
         Assert.True(File.Exists(ArmEnvironment.InstallDir & "/ACIT2017.mdb"))
         Assert.True(File.Exists(ArmEnvironment.InstallDir & "/ACIT.mdw"))
+
+        ' ExecCmd, which runs expand.exe, gives the tool's exit code, and -1 when the tool cannot be started.
+        Dim sCab As String = Path.Combine(ArmEnvironment.Data, "files.gdmdata.example", "ARMupdt", "ACITmdw.cab")
+        Assert.Equal(0, ExecCmd(0, "expand.exe", """" & sCab & """ """ & ArmEnvironment.Root & "/ACIT.mdw"""))
+        Assert.Equal(-1, ExecCmd(0, ArmEnvironment.Root & "/missing/expand.exe", """" & sCab & """ ""x"""))
     End Sub
 
     <Fact>
-    Public Sub HttpDownloadFallsBackFromHttpsToHttpThroughTheProxyOnly()
+    Public Sub HttpDownloadFetchesOverHttpsThroughTheProxyOnly()
         ArmEnvironment.Serve("files.vendor.example/ARMupdt/hello.txt", "hello")
         Dim sFile As String = Path.Combine(ArmEnvironment.Root, "hello.txt")
         Assert.True(CBool(HttpDownload("https://files.vendor.example/ARMupdt/hello.txt", "", "", sFile, 0, "")))
         Assert.Equal("hello", File.ReadAllText(sFile))
         File.Delete(sFile)
 
-        ' A file the server lacks: False, and no file is left.
+        ' A file larger than the size the caller expects is still fetched whole.
+        ArmEnvironment.Serve("files.vendor.example/ARMupdt/large.bin", New String("x"c, 300000))
+        Assert.True(CBool(HttpDownload("https://files.vendor.example/ARMupdt/large.bin", "", "", sFile, 100, "")))
+        Assert.Equal(300000, New FileInfo(sFile).Length)
+        File.Delete(sFile)
+
+        ' A file the server lacks: False, no file is left, and it is not asked for again over http.
+        Dim sLog As String = sProgDirs(10).Replace("\", "/") & "ARMupdtDebug.txt"
+        File.WriteAllText(sLog, "")
         Assert.False(CBool(HttpDownload("https://files.vendor.example/ARMupdt/missing.txt", "", "", sFile, 0, "")))
         Assert.False(File.Exists(sFile))
+        Assert.DoesNotContain("http://files.vendor.example", File.ReadAllText(sLog))
+        File.Delete(sLog)
 
         ' Without the proxy setting the vendor's host cannot be reached.
         UseProxyServer = False
