@@ -1008,7 +1008,6 @@ Module modACIT
           If IsBASFdef_or_APN() = 1 Then
             ComponentInfo(NumKeys).Key = "RALLETEC"
           Else
-            NumKeys = NumKeys + 1
             ComponentInfo(NumKeys).Key = "RALLETEC_APN"
           End If
           ComponentInfo(NumKeys).Updt_Path = ""

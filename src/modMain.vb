@@ -970,10 +970,10 @@ Module modMain
                             Else
                                 If RunType = eRunType.SetStatusInReg Then
                                     If InStr(ComponentInfo(i).Updt_Version, "Beta", CompareMethod.Text) Then
-                                        Exit For
+                                        GoTo UpdateNeedsUpdate
                                     End If
                                 End If
-                                If String.Compare(Mid(ComponentInfo(i).Updt_Version, 1, 1), CStr(Mid(ComponentInfo(i).CurrentVersion.Trim, 1, 1) = 0)) <> 0 AndAlso String.Compare(ComponentInfo(i).Updt_Version, ComponentInfo(i).CurrentVersion.Trim) = 1 Then
+                                If String.Compare(Mid(ComponentInfo(i).Updt_Version, 1, 1), Mid(ComponentInfo(i).CurrentVersion.Trim, 1, 1)) = 0 AndAlso String.Compare(ComponentInfo(i).Updt_Version, ComponentInfo(i).CurrentVersion.Trim) = 1 Then
                                     ComponentInfo(i).CurrentStatus = eStatusType.UpdateAvailable
                                 ElseIf String.Compare(Mid(ComponentInfo(i).Updt_Version, 1, 1), CStr(Not (Mid(ComponentInfo(i).CurrentVersion.Trim, 1, 1) = 0))) <> 0 AndAlso Val(ComponentInfo(i).Updt_Version) > Val(ComponentInfo(i).CurrentVersion.Trim) Then
                                     ComponentInfo(i).CurrentStatus = eStatusType.UpdateAvailable

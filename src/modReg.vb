@@ -40,7 +40,8 @@ Module modReg
             End If
 
         Catch ex As Exception
-            lGetRegistryString = Err.Number
+            lRC = Err.Number
+            If Not oRegKey Is Nothing Then oRegKey.Close()
         End Try
         lGetRegistryString = lRC
 
@@ -94,7 +95,9 @@ Module modReg
     Public Sub DeleteHKLMRegistryKey(sKey As String)
 
         Try
-            If Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sKey) IsNot Nothing Then
+            Dim oRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sKey)
+            If oRegKey IsNot Nothing Then
+                oRegKey.Close()
                 Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(sKey)
             End If
 

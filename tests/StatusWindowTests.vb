@@ -263,6 +263,12 @@ Public Class StatusWindowTests
         SetStatus(0)
         Assert.Equal(eStatusType.Updated, ComponentInfo(0).CurrentStatus)
         Assert.Equal(eStatusType.UpdateAvailable, ComponentInfo(2).CurrentStatus)
+
+        ' An installed version with more digits than the offered one is the newer.
+        ComponentInfo(1).Updt_Version = "920261201"
+        ComponentInfo(1).CurrentVersion = "1020250101"
+        SetStatus(1)
+        Assert.Equal(eStatusType.UpToDate, ComponentInfo(1).CurrentStatus)
     End Sub
 
     <Fact>
