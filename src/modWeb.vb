@@ -120,10 +120,7 @@ Module modWeb
             Catch ex As Exception
 
                 success = False
-
-                If Not success = True Then
-                    ARMValUp.WriteToDebugLog("httpDownload: Error" & ControlChars.CrLf & URI & ControlChars.CrLf & ex.Message)
-                End If
+                ARMValUp.WriteToDebugLog("httpDownload: Error" & ControlChars.CrLf & URI & ControlChars.CrLf & ex.Message)
 
             End Try
 
