@@ -124,7 +124,6 @@ E0:
     ''' <summary>
     ''' True (-1) for Nothing or empty text, or text of only spaces, CR, LF and NULs. The test runs
     ''' on UTF-16 bytes, so a character is blank only when both its bytes are 0, 10, 13 or 32.
-    ''' klTalmero and klBASFtech supply the 10 and 13.
     ''' </summary>
     Public Function IsNullString(ByRef sString As String) As Integer
         On Error GoTo E0
@@ -135,7 +134,7 @@ E0:
             Dim oBytes() As Byte = System.Text.UnicodeEncoding.Unicode.GetBytes(sString)
             For ix = 0 To UBound(oBytes)
                 x = oBytes(ix)
-                If x > 0 And x <> 32 And x <> klBASFtech And x <> klTalmero Then
+                If x > 0 And x <> 32 And x <> 13 And x <> 10 Then
                     IsNullString = False
                     Exit For
                 End If
@@ -322,7 +321,7 @@ E0:
         Dim sVersion As String
         If Len(RTrim(sParam)) = 0 Then Exit Sub
         ' Version 10 shows as "2015".
-        If UserInfo.Version = klTalmero Then
+        If UserInfo.Version = 10 Then
             sVersion = "2015"
         Else
             sVersion = UserInfo.Version.ToString
