@@ -39,7 +39,6 @@ E0:
     Function sIniSetting(ByVal sIniFile As String, ByVal sSection As String, ByVal sOrigItemID As String) As String
         Dim z As Short
         Dim y As Short
-        Dim xx As Boolean
         Dim sCompactID As String
         Dim sThisID As String
         Dim sSettings(10) As String
@@ -47,9 +46,6 @@ E0:
         oValue = ""
         sCompactID = UCase$(sOrigItemID)
         sCompactID = sCompact(sCompactID)
-        Dim sValue As String = ""
-        Dim kx As Integer
-        kx = 0
         y = iReadIniSection(sSection, sSettings, sIniFile)
         Dim sArray() As Char = "=".ToCharArray
         Dim A() As String = Nothing
@@ -65,7 +61,6 @@ E0:
                 Else
                     oValue = A(1)
                 End If
-                xx = True
                 Exit For
             End If
         Next z
@@ -79,7 +74,6 @@ E0:
     Function iReadIniSection(ByRef sSectionName As String, ByRef sSettings() As String, ByRef sFileName As String) As Short
         Dim y As Short
         Dim z As Short
-        Dim ix As Integer
         If Not IsNullString(sSectionName) Then
             Dim fs As FileStream = Nothing
             On Error GoTo E0
@@ -159,7 +153,6 @@ E0:
     Public Function iDoFileStreamOpen(ByVal Op As Short, ByRef sFileName As String, ByRef fs As FileStream) As Integer
 5000:
         Dim iStatus As Short
-        Dim sTempFile As String
         If IsNullString(sFileName) Then Exit Function
         On Error GoTo E0
         iStatus = -1
@@ -274,7 +267,6 @@ ErrReturn:
     Public Function iDoFileOpen(ByVal Op As Short, ByRef sFileName As String) As Short
 5000:
         Dim iStatus As Short
-        Dim sTempFile As String
         If Len(sFileName) = 0 Then Exit Function
         On Error GoTo E0
         iStatus = FreeFile()
@@ -341,11 +333,6 @@ E0:
     ''' Doubles apostrophes for a single-quoted SQL literal: O'Brien becomes O''Brien.
     ''' </summary>
     Public Sub DoubleApostropheForSelect(ByRef sItem As String)
-        Dim Ix As Short
-        Dim Cx As Short
-        Dim s0 As String
-        Dim sXout As String
-        Dim iL As Integer
         Try
             If sItem Is Nothing OrElse sItem.Length = 0 Then Exit Sub
             If Not sItem.Contains("'") Then Exit Sub
@@ -365,14 +352,9 @@ E0:
     ''' "def".
     ''' </summary>
     Public Function sParseLine(ByRef sInLine As String, SepChar As Integer) As String
-        Dim nxq As Integer
-        Dim nxb As Integer
-        Dim nxp As Integer
         Dim bQuotesAreSeparators As Boolean
         Dim Ix As Integer
-        Dim Iy As Integer
         Dim iQuote As Integer
-        Dim bSepChar As Integer
         Dim Result As String
         Dim iChar As Integer
         On Error GoTo E0
@@ -389,10 +371,8 @@ E0:
 
         Dim iStart As Integer
         Dim iEnd As Integer
-        Dim iRparenCount As Integer
         Dim iLparenCount As Integer
         Dim iSBcount As Integer
-        Dim iBBcount As Integer
         iStart = 1
         iEnd = -1
         For Ix = 1 To iLen
