@@ -404,7 +404,7 @@ Public Class SelectUpdatesForm
     End Sub
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOptions.Click
+    Private Sub btnOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOptions.Click
         Dim frmO As OptionsForm = New OptionsForm()
         frmO.ShowDialog()
         frmO.Dispose()

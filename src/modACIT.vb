@@ -1104,7 +1104,7 @@ Module modACIT
       Case Is = 2 ' GDMORD with Due Date
         sMessage = "ARM Upgrade Status: TELVINO will send new license after receiving payment."
     End Select
-    SubstituteReplacableParams(sMessage, UserInfo)
+    SubstituteReplaceableParams(sMessage, UserInfo)
     Return sMessage
   End Function
 

@@ -309,7 +309,7 @@ E0:
     Public Function sUpTrim(ByVal sItem As String) As String
         Return UCase(Trim(sItem))
     End Function
-    Public Sub SubstituteReplacableParams(ByRef sParam As String, ByVal UserInfo As modACIT.ClientInfoType)
+    Public Sub SubstituteReplaceableParams(ByRef sParam As String, ByVal UserInfo As modACIT.ClientInfoType)
         Dim sVersion As String
         If Len(RTrim(sParam)) = 0 Then Exit Sub
         ' Version 10 shows as "2015".

@@ -14,7 +14,7 @@ Public Enum eATDfootnotes
 End Enum
 
 ''' <summary>What CalcCustExpirationDate returns for an expired customisation.</summary>
-Public Enum eMainet
+Public Enum eMaintEnd
     Expired = -1
 End Enum
 

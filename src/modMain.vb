@@ -823,7 +823,7 @@ Module modMain
                             End If
                         Else
                             If UserCompanyID <> 6 And UserCompanyID <> 7 Then
-                                If ComponentInfo(i).MaintEndDate = eMainet.Expired Then
+                                If ComponentInfo(i).MaintEndDate = eMaintEnd.Expired Then
                                     sMaintEndCol = "**Expired"
                                     ExpirationFootnotes = ExpirationFootnotes Or eATDfootnotes.Dictionaryexpired
                                     Bold = -1
@@ -952,7 +952,7 @@ Module modMain
                 End If
 
             End If
-            If ComponentInfo(i).MaintEndDate = eMainet.Expired Then
+            If ComponentInfo(i).MaintEndDate = eMaintEnd.Expired Then
                 ComponentInfo(i).CurrentStatus = eStatusType.Expired
             Else
                 If ForceDefUpdate Then

@@ -179,7 +179,7 @@ Public Class StatusWindowTests
         Assert.Equal(CInt(Today.AddDays(30).ToOADate), CalcCustExpirationDate(16, 16, 16, 0))
         Assert.Equal(CInt(Today.AddDays(30).AddYears(1).ToOADate), CalcCustExpirationDate(16, 16, 0, 0))
         Assert.Equal(CInt(Today.AddDays(-30).AddYears(1).ToOADate), CalcCustExpirationDate(8, 8, 0, 0))
-        Assert.Equal(CInt(eMainet.Expired), CalcCustExpirationDate(8, 8, 0, 8))
+        Assert.Equal(CInt(eMaintEnd.Expired), CalcCustExpirationDate(8, 8, 0, 8))
         Assert.Equal(0, CalcCustExpirationDate(8, 0, 0, 8))
 
         Dim c As ClientInfoType = Client(AddIns:=16)
@@ -252,7 +252,7 @@ Public Class StatusWindowTests
         ComponentInfo(1).CurrentVersion = "20261201"
         ComponentInfo(2).CurrentVersion = ""
         ComponentInfo(3).CurrentVersion = "20261201"
-        ComponentInfo(3).MaintEndDate = eMainet.Expired
+        ComponentInfo(3).MaintEndDate = eMaintEnd.Expired
         SetStatus()
         Assert.Equal({eStatusType.UpdateAvailable, eStatusType.UpToDate, eStatusType.UpdateAvailable, eStatusType.Expired},
                      ComponentInfo.Select(Function(ci) ci.CurrentStatus).ToArray())
