@@ -355,7 +355,7 @@ Public Class SelectUpdatesForm
 
 
         msg = ""
-        If ExpirationFootnotes And 5 Then
+        If ExpirationFootnotes And (eATDfootnotes.ARM9expiration Or eATDfootnotes.ARM9expired) Then
             cmdRenew.Visible = True
             If ARMValUp.IsDemoSN(SN) Then
                 msg = String.Concat(msg, "*Demonstration License cannot be renewed.  Select 'Order Form' button to order a Full license", vbCrLf)
@@ -366,11 +366,11 @@ Public Class SelectUpdatesForm
             End If
         End If
 
-        If ExpirationFootnotes And 2 Then
+        If ExpirationFootnotes And eATDfootnotes.Dictionaryexpired Then
             msg = String.Concat(msg, "**Request Customization renewal in ARM: Select Help, then Request Corporate ARM Customization", vbCrLf)
         End If
 
-        If ExpirationFootnotes And 4 Then
+        If ExpirationFootnotes And eATDfootnotes.ARM9expired Then
             cmdOK.Enabled = False
             cmdCancel.Text = "Close"
         Else
@@ -434,7 +434,7 @@ Public Class SelectUpdatesForm
         Dim Path As String
         Dim File As String
 
-        lGetRegistryString(&H80000002, "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", StringValue)
+        lGetRegistryString(HKEY_LOCAL_MACHINE, "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", StringValue)
         If IsNullString(StringValue) Then
             On Error Resume Next
             Path = System.IO.Path.GetTempPath()
@@ -448,7 +448,7 @@ Public Class SelectUpdatesForm
                 iDeleteFile(File)
             End If
 
-            lGetRegistryString(&H80000002, "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", StringValue)
+            lGetRegistryString(HKEY_LOCAL_MACHINE, "SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", StringValue)
             If IsNullString(StringValue) Then
                 Ok = False
                 ARMValUp.MsgBoxWithLog("Unable to install ARM prerequisite: .NET 4.5")
@@ -466,9 +466,9 @@ Public Class SelectUpdatesForm
         Dim PathR As String
         Dim PathRexe As String
 
-        lGetRegistryString(-2147483646, "Software\R-core\R", "InstallPath", sVal)   'R 64-bit
+        lGetRegistryString(HKEY_LOCAL_MACHINE, "Software\R-core\R", "InstallPath", sVal)   'R 64-bit
         If IsNullString(sVal) Then
-            lGetRegistryString(-2147483646, "Software\R-core\R32", "InstallPath", sVal)   'R 32-bit (none available at this time)
+            lGetRegistryString(HKEY_LOCAL_MACHINE, "Software\R-core\R32", "InstallPath", sVal)   'R 32-bit (none available at this time)
         End If
 
         If IsNullString(sVal) Then
@@ -493,9 +493,9 @@ Public Class SelectUpdatesForm
                 iDeleteFile(PathR)
             End If
 
-            lGetRegistryString(-2147483646, "Software\R-core\R", "InstallPath", sVal)   'R 64-bit
+            lGetRegistryString(HKEY_LOCAL_MACHINE, "Software\R-core\R", "InstallPath", sVal)   'R 64-bit
             If IsNullString(sVal) Then
-                lGetRegistryString(-2147483646, "Software\R-core\R32", "InstallPath", sVal)   'R 32-bit (none available at this time)
+                lGetRegistryString(HKEY_LOCAL_MACHINE, "Software\R-core\R32", "InstallPath", sVal)   'R 32-bit (none available at this time)
             End If
 
             If IsNullString(sVal) Then
@@ -570,7 +570,7 @@ Public Class SelectUpdatesForm
         Dim sVal As String
         If OkToInstall = -1 Then 'check version requirements
             If Not IsNullString(ComponentInfo(InstallKey).RequiredARMversion) Then
-                If lGetRegistryString(-2147483646, "Software\Garredex Data Management\ARM\A\WebUpdt\armupdtA", "Version", sVal) = 0 Then
+                If lGetRegistryString(HKEY_LOCAL_MACHINE, "Software\Garredex Data Management\ARM\A\WebUpdt\armupdtA", "Version", sVal) = 0 Then
                     If CInt(Strings.Left(sVal, 8)) < Val(ComponentInfo(InstallKey).RequiredARMversion) Then
 
                         OkToInstall = 0

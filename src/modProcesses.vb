@@ -216,9 +216,9 @@ Module modProcesses
 		' lParam 3521.
 		handle = FindWindow(lpCN, sWindowName)
 
-		wMsg = 1032
+		wMsg = Native.Win32.CustomMsg.SH_BECOME_DONT_START_MESSAGE
 		wParam = 0
-		lParam = 3521
+		lParam = Native.Win32.CustomMsg.SH_BECOME_MAGIC_LONG
 
 		result = SendMessage(handle, wMsg, wParam, lParam)
 		ARMmessagesARMtoForeFront = result
@@ -240,7 +240,7 @@ Module modProcesses
 		' Message 1031 with lParam 3521 must match what the ARM window expects.
 		wMsg = 1031
 		wParam = 0
-		lParam = 3521
+		lParam = Native.Win32.CustomMsg.SH_BECOME_MAGIC_LONG
 
 		result = SendMessage(handle, wMsg, wParam, lParam)
 		ARMmessagesCloseARM = result
