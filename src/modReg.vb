@@ -8,7 +8,7 @@ Module modReg
     Public Const KEY_ENUMERATE_SUB_KEYS As Short = &H8
     Public Const KEY_NOTIFY As Short = &H10
     Public Const KEY_QUERY_VALUE As Short = &H1
-    Public Const KEY_READ As Boolean = True
+    Public Const KEY_READ As Integer = (STANDARD_RIGHTS_READ Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY) And Not SYNCHRONIZE
 
     Public Function lGetRegistryString(lMasterKey As Integer, ByRef sKeyToOpen As String, ByRef sKey As String,
         ByRef sValue As String) As Integer
