@@ -438,15 +438,15 @@ Module modMain
     End Sub
     Public Sub ARMupdtPre()
         On Error Resume Next
-        Dim f3 As String
-        Dim f31 As String
-        f3 = sTrailingBackslash(1, System.IO.Path.GetTempPath)
-        f31 = f3 & "ARMupdtPre.exe"
-        Call iDeleteFile(f31)
-        HttpDownload("https://files.vendor.example/ARMupdt/ARMupdtPre.exe", "", "", f31, 0, "Installing ARM Prerequisite")
-        If My.Computer.FileSystem.FileExists(f31) = True Then
-            Call ExecuteProcess(ProcessWindowStyle.Normal, f31, "55000", True, True)
-            Call iDeleteFile(f31)
+        Dim sTempFolder As String
+        Dim sPreExe As String
+        sTempFolder = sTrailingBackslash(1, System.IO.Path.GetTempPath)
+        sPreExe = sTempFolder & "ARMupdtPre.exe"
+        Call iDeleteFile(sPreExe)
+        HttpDownload("https://files.vendor.example/ARMupdt/ARMupdtPre.exe", "", "", sPreExe, 0, "Installing ARM Prerequisite")
+        If My.Computer.FileSystem.FileExists(sPreExe) = True Then
+            Call ExecuteProcess(ProcessWindowStyle.Normal, sPreExe, "55000", True, True)
+            Call iDeleteFile(sPreExe)
         End If
     End Sub
 
@@ -462,7 +462,6 @@ Module modMain
     End Function
 
     Public Sub SetACITVersion()
-        Dim sST As String = ""
         ACITver = 0
         If ARMversion >= 9 Then ACITver = 2017
     End Sub
@@ -1386,11 +1385,10 @@ UpdateNeedsUpdate:
         Dim VCRuntimeRet As Boolean
         Dim sSysDir As String
         Dim i As Integer
-        Dim s99 As String
-        Dim f1 As String
-        Dim f11 As String
-        Dim f3 As String
-        Dim f31 As String
+        Dim sRuntimeKey As String
+        Dim sTempFolder As String
+        Dim sVCRedistExe As String
+        Dim sSQLiteExe As String
         Dim sURL As String
         Dim lRet As Integer
         Dim sRes As String
@@ -1403,23 +1401,23 @@ UpdateNeedsUpdate:
         If ret = 0 Then
             If TryToInstall Then
                 On Error Resume Next
-                f3 = sTrailingBackslash(1, System.IO.Path.GetTempPath)
+                sTempFolder = sTrailingBackslash(1, System.IO.Path.GetTempPath)
                 sURL = "https://files.vendor.example/SQLite/SQLite3ODBC.exe"
                 If Environment.OSVersion.Version.Major = 6 Then
                     If Environment.OSVersion.Version.Minor = 1 Then
                         sURL = "https://files.vendor.example/SQLite/sqliteodbc_full.exe"
                     End If
                 End If
-                f31 = f3 & "SQLite3ODBC.exe"
-                Call iDeleteFile(f31)
-                Call HttpDownload(sURL, "", "", f31, 0, "Installing ARM Prerequisite:SQLite")
-                If My.Computer.FileSystem.FileExists(f31) Then
+                sSQLiteExe = sTempFolder & "SQLite3ODBC.exe"
+                Call iDeleteFile(sSQLiteExe)
+                Call HttpDownload(sURL, "", "", sSQLiteExe, 0, "Installing ARM Prerequisite:SQLite")
+                If My.Computer.FileSystem.FileExists(sSQLiteExe) Then
                     Dim sSrq As String = "Check for Updates - Security Confirmation"
                     Dim MsgTxt As String = "Updating to ARM 2020.1 or newer requires the installation of SQLite System Files. This may require elevated privileges to complete.  If prompted by the Windows UAC, please allow the process to continue."
                     MsgBox(MsgTxt, vbOKOnly + vbInformation, sSrq)
                     VCRuntimeRet = True
-                    Call ExecuteProcess(ProcessWindowStyle.Normal, f31, "/s", True, True)
-                    Call iDeleteFile(f31)
+                    Call ExecuteProcess(ProcessWindowStyle.Normal, sSQLiteExe, "/s", True, True)
+                    Call iDeleteFile(sSQLiteExe)
                 End If
                 ret = My.Computer.FileSystem.FileExists(sSysDir & "\" & "sqlite3odbc" & ".dll")
             End If
@@ -1427,8 +1425,8 @@ UpdateNeedsUpdate:
         If ret <> 0 Then
             ret = 0
             For i = 11 To 11
-                s99 = "SOFTWARE\Microsoft\DevDiv\vc\Servicing\" & i.ToString & ".0" & "\RuntimeMinimum"
-                lRet = lGetRegistryString(HKEY_LOCAL_MACHINE, s99, "Install", sRes)
+                sRuntimeKey = "SOFTWARE\Microsoft\DevDiv\vc\Servicing\" & i.ToString & ".0" & "\RuntimeMinimum"
+                lRet = lGetRegistryString(HKEY_LOCAL_MACHINE, sRuntimeKey, "Install", sRes)
                 If lRet = 0 Then
                     ret = Val(sRes) = 1
                     If ret Then
@@ -1444,15 +1442,15 @@ UpdateNeedsUpdate:
                     MsgBox(MsgTxt, vbOKOnly + vbInformation, sSrq)
                 End If
 
-                f1 = sTrailingBackslash(1, System.IO.Path.GetTempPath)
-                f11 = f1 & "vcredist_2012(4)_x86.exe"
-                Call iDeleteFile(f11)
-                Call HttpDownload("https://files.vendor.example/SQLite/vcredist_2012(4)_x86.exe", "", "", f11, 0, "Installing ARM Prerequisite:VC++")
-                If My.Computer.FileSystem.FileExists(f11) Then
-                    Call ExecuteProcess(ProcessWindowStyle.Normal, f11, "", True, True)
-                    Call iDeleteFile(f11)
-                    s99 = "SOFTWARE\Microsoft\DevDiv\vc\Servicing\11.0\RuntimeMinimum"
-                    lRet = lGetRegistryString(HKEY_LOCAL_MACHINE, s99, "Install", sRes)
+                sTempFolder = sTrailingBackslash(1, System.IO.Path.GetTempPath)
+                sVCRedistExe = sTempFolder & "vcredist_2012(4)_x86.exe"
+                Call iDeleteFile(sVCRedistExe)
+                Call HttpDownload("https://files.vendor.example/SQLite/vcredist_2012(4)_x86.exe", "", "", sVCRedistExe, 0, "Installing ARM Prerequisite:VC++")
+                If My.Computer.FileSystem.FileExists(sVCRedistExe) Then
+                    Call ExecuteProcess(ProcessWindowStyle.Normal, sVCRedistExe, "", True, True)
+                    Call iDeleteFile(sVCRedistExe)
+                    sRuntimeKey = "SOFTWARE\Microsoft\DevDiv\vc\Servicing\11.0\RuntimeMinimum"
+                    lRet = lGetRegistryString(HKEY_LOCAL_MACHINE, sRuntimeKey, "Install", sRes)
                     If lRet = 0 Then
                         ret = Val(sRes) = 1
                     End If
