@@ -120,7 +120,7 @@ Public Class SelectUpdatesForm
         Ok = CheckPrerequisites()
         If Ok AndAlso bHasARM10 Then
             If InStr(ComponentInfo(0).Updt_Exe, "Upgrade", CompareMethod.Text) Then
-                Dim f As New TELVINO.ARMupdtInst.frmEULA
+                Dim f As New frmEULA
                 Dim ret As Integer = f.ShowDialog()
                 Ok = (ret = DialogResult.OK)
                 f.Dispose()

@@ -1053,7 +1053,6 @@ Module modACIT
     Dim iTmp As Integer
 
     sSQL = "Select DBDS from DBInfo"
-    RecSet = New ADODB.Recordset
     RecSet.Open(sSQL, ado_Conn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockBatchOptimistic, CommandTypeEnum.adCmdText)
     If Not RecSet.EOF Then
       RecSet.MoveFirst()

@@ -154,38 +154,38 @@ Module modMain
                 End If
 
                 If RunType <> eRunType.InstallLicense Then
-                    Dim SelectUpdatesFormLauch As SelectUpdatesForm
+                    Dim SelectUpdatesFormLaunch As SelectUpdatesForm
 
-                    SelectUpdatesFormLauch = New SelectUpdatesForm
-                    Call SelectUpdatesFormLauch.SetVersionCaptions()
-                    frmActive = SelectUpdatesFormLauch
-                    If SN > 0 Then SelectUpdatesFormLauch.Text = SelectUpdatesFormLauch.Text & " (Serial Number = " & SN.ToString & ")"
-                    If CInt(ThisClient.MsgIdx) > 0 Or ARMversion < 10 Then Call DisplayUserSpecificMessages(SelectUpdatesFormLauch, ThisClient)
-                    If CompanyHasFixedARMversion(ThisClient.CompanyID) = False Then Call DisplayGeneralMessages(SelectUpdatesFormLauch, ThisClient)
+                    SelectUpdatesFormLaunch = New SelectUpdatesForm
+                    Call SelectUpdatesFormLaunch.SetVersionCaptions()
+                    frmActive = SelectUpdatesFormLaunch
+                    If SN > 0 Then SelectUpdatesFormLaunch.Text = SelectUpdatesFormLaunch.Text & " (Serial Number = " & SN.ToString & ")"
+                    If ThisClient.MsgIdx > 0 Or ARMversion < 10 Then Call DisplayUserSpecificMessages(SelectUpdatesFormLaunch, ThisClient)
+                    If CompanyHasFixedARMversion(ThisClient.CompanyID) = False Then Call DisplayGeneralMessages(SelectUpdatesFormLaunch, ThisClient)
 
                     Do
                         Call ReadUpdateInfoFromRegistry()
                         If InternetConnectionOK = True Then
-                            Call ReadUpdateInfoFromWebIni(SelectUpdatesFormLauch)
+                            Call ReadUpdateInfoFromWebIni(SelectUpdatesFormLaunch)
                             Call SetStatus()
-                            Call BuildFormTable(SelectUpdatesFormLauch, ATD_NumOpenQuotes)
+                            Call BuildFormTable(SelectUpdatesFormLaunch, ATD_NumOpenQuotes)
                             frmMsg.Hide()
                         Else
                             Call SetStatus()
-                            Call UpdateFormTable(SelectUpdatesFormLauch)
-                            SelectUpdatesFormLauch.cmdCancel.Text = "Close"
+                            Call UpdateFormTable(SelectUpdatesFormLaunch)
+                            SelectUpdatesFormLaunch.cmdCancel.Text = "Close"
                         End If
                         If ForceUpdate = eForceUpdate.NoPrompt Then
-                            SelectUpdatesFormLauch.Show()
-                            SelectUpdatesFormLauch.RunSelectedUpdates(0)
+                            SelectUpdatesFormLaunch.Show()
+                            SelectUpdatesFormLaunch.RunSelectedUpdates(0)
                         Else
-                            SelectUpdatesFormLauch.EnableOkButton()
-                            SelectUpdatesFormLauch.cmdRenew.Tag = ThisClient.Name & "|" & ThisClient.PassWord
-                            SelectUpdatesFormLauch.AddFootnotes(ATD_NumOpenQuotes)
-                            SelectUpdatesFormLauch.ShowDialog()
+                            SelectUpdatesFormLaunch.EnableOkButton()
+                            SelectUpdatesFormLaunch.cmdRenew.Tag = ThisClient.Name & "|" & ThisClient.PassWord
+                            SelectUpdatesFormLaunch.AddFootnotes(ATD_NumOpenQuotes)
+                            SelectUpdatesFormLaunch.ShowDialog()
                             'Start the updates if option selected
-                            If Len(SelectUpdatesFormLauch.cmdCancel.Tag) Then
-                                SelectUpdatesFormLauch.RunSelectedUpdates(1)
+                            If Len(SelectUpdatesFormLaunch.cmdCancel.Tag) Then
+                                SelectUpdatesFormLaunch.RunSelectedUpdates(1)
                                 bProceed = False 'RunUpdater will restart and loop from there.
                             End If
                         End If
