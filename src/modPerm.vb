@@ -72,8 +72,8 @@ Module modPerm
         Dim Cur As String = Now.ToString
         Dim AfterNow As String = ""
         On Error Resume Next
-        Dim txtFile As Object = sTrailingBackslash(1, sFolder) & "PermTest.txt"
-        If My.Computer.FileSystem.FileExists(CStr(txtFile)) Then
+        Dim txtFile As String = sTrailingBackslash(1, sFolder) & "PermTest.txt"
+        If My.Computer.FileSystem.FileExists(txtFile) Then
             retval = iDeleteFile(txtFile)
             If retval Then
                 TestFolderRights = TestFolderRights Or &H8
